@@ -15,6 +15,7 @@ if [ "$1" = test ]; then
 fi
 mkdir -p "$DATA"
 trap 'kill $(jobs -p) 2>/dev/null; wait' EXIT
+trap exit INT TERM
 
 if [ ! -d "$DATA/mysql" ]; then
     mariadb-install-db --no-defaults --datadir="$DATA/mysql" --user="$(whoami)" \
