@@ -93,6 +93,10 @@ Partial Public Class ImportMaterialProductCostTableData
                 If intDisplayPage >= 1 Then
                     Select Case importCostType
                         Case COSTTYPE_PRODUCT
+                            Dim lstProductCostTable_Data As List(Of ImportProductCostTable_Data) = CType(Session("CostTableListFromFile"), List(Of ImportProductCostTable_Data))
+                            If Not lstProductCostTable_Data Is Nothing Then
+                                Call DisplayProductCostTableList(lstProductCostTable_Data, intDisplayPage, False)
+                            End If
                         Case Else
                             ' CostTableListFromFile holds either a material or a product list
                             ' under the same key. If the session holds the other type, CType
@@ -190,9 +194,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
                 FileUpload1.SaveAs(strExcelPath)
 
-                ' The extension match is case-sensitive; for example ".CSV" falls to Invalid file
-                ' type.
-                Select Case strExcelExtension
+                Select Case strExcelExtension.ToLower
 
                     Case ".csv"
                         chkExcelFile = False
@@ -285,10 +287,14 @@ Partial Public Class ImportMaterialProductCostTableData
                 strImportErrorMessage = BackOfficeReport.GetLanguageText(dtLangData, 8, strLangColumnName, "กรุณาเลือก file ที่ต้องการจะ import ก่อน")
                 ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & strImportErrorMessage & "');", True)
 
-                ' With no file chosen, an empty material list is rendered whatever the import
-                ' type. This also replaces the stored session list, so a later import click finds
-                ' no rows.
-                Call DisplayMaterialCostTableList(New List(Of ImportMaterialCostTable_Data), 0, False)
+                ' With no file chosen, an empty list of the import type is rendered. This also
+                ' replaces the stored session list, so a later import click finds no rows.
+                Select Case importCostType
+                    Case COSTTYPE_PRODUCT
+                        Call DisplayProductCostTableList(New List(Of ImportProductCostTable_Data), 0, False)
+                    Case Else
+                        Call DisplayMaterialCostTableList(New List(Of ImportMaterialCostTable_Data), 0, False)
+                End Select
             End If
 
         Catch ex As Exception
