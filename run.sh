@@ -1,19 +1,19 @@
 #!/bin/bash
 # Builds the site, starts MariaDB with the schema and the sample data, fastcgi-mono-server4 and
 # nginx on 127.0.0.1, prints the page's address and stops all of them on Ctrl-C.
-# "./run.sh test" does the same on a new database, runs the tests and stops.
+# "./run.sh test" does the same on a new database of its own, runs the tests and stops.
 set -e
 cd "$(dirname "$0")"
-DATA=$PWD/.data
+DATA=$PWD/.data/${1:-run}
 SOCKET=$DATA/mysqld.sock
 PAGE=http://127.0.0.1:8080/ImportMaterialProductCostTableData.aspx
 
 dotnet build src/App.vbproj -nologo -v q
 if [ "$1" = test ]; then
     dotnet build tests/App.Tests.vbproj -nologo -v q
-    rm -rf "$DATA/mysql"
+    rm -rf "$DATA"
 fi
-mkdir -p "$DATA"
+mkdir -p "$DATA" .data
 trap 'kill $(jobs -p) 2>/dev/null; wait' EXIT
 trap exit INT TERM
 
