@@ -85,18 +85,12 @@ Namespace BackOfficeSettingSQL
         ''' transaction; a material already in the group gets the new cost.
         ''' </summary>
         Public Shared Function Import_MateiralCost_AddMaterialCostList(dbUtil As POSMySQL.POSControl.CDBUtil, objCnn As MySql.Data.MySqlClient.MySqlConnection, costGroupID As Integer, materialCostList As List(Of ImportMaterialCostTable_Data), staffID As Integer, ByRef errorMessage As String) As Boolean
-            Dim costRows As New List(Of Object())
-            For Each materialData As ImportMaterialCostTable_Data In materialCostList
-                If materialData.CanInsertData = False Then
-                    errorMessage = "The list holds rows that cannot be imported"
-                    Return False
-                End If
-                costRows.Add(New Object() {materialData.MaterialCode, materialData.Cost, 0, 0})
-            Next
-            Return WriteCostList(objCnn, "INSERT INTO materialcost (MaterialCostGroupID, MaterialID, Cost, UpdateStaffID, UpdateDate) " &
+            Return WriteCostList(objCnn, materialCostList.TrueForAll(Function(materialData) materialData.CanInsertData),
+                                 materialCostList.ConvertAll(Function(materialData) New Object() {materialData.MaterialCode, materialData.Cost, 0, 0}),
+                                 "INSERT INTO materialcost (MaterialCostGroupID, MaterialID, Cost, UpdateStaffID, UpdateDate) " &
                                  "SELECT @group, MaterialID, @cost, @staff, NOW() FROM materials WHERE MaterialCode = @code " &
                                  "ON DUPLICATE KEY UPDATE Cost = VALUES(Cost), UpdateStaffID = VALUES(UpdateStaffID), UpdateDate = VALUES(UpdateDate)",
-                                 costGroupID, costRows, staffID, errorMessage)
+                                 costGroupID, staffID, errorMessage)
         End Function
 
         ''' <summary>
@@ -104,25 +98,25 @@ Namespace BackOfficeSettingSQL
         ''' a product already there for the same month and year gets the new cost.
         ''' </summary>
         Public Shared Function Import_ProductCost_AddProductCostList(dbUtil As POSMySQL.POSControl.CDBUtil, objCnn As MySql.Data.MySqlClient.MySqlConnection, costGroupID As Integer, productCostList As List(Of ImportProductCostTable_Data), staffID As Integer, ByRef errorMessage As String) As Boolean
-            Dim costRows As New List(Of Object())
-            For Each productData As ImportProductCostTable_Data In productCostList
-                If productData.CanInsertData = False Then
-                    errorMessage = "The list holds rows that cannot be imported"
-                    Return False
-                End If
-                costRows.Add(New Object() {productData.ProductCode, productData.Cost, productData.CostMonth, productData.CostYear})
-            Next
-            Return WriteCostList(objCnn, "INSERT INTO productcost (ProductCostGroupID, ProductID, CostMonth, CostYear, Cost, UpdateStaffID, UpdateDate) " &
+            Return WriteCostList(objCnn, productCostList.TrueForAll(Function(productData) productData.CanInsertData),
+                                 productCostList.ConvertAll(Function(productData) New Object() {productData.ProductCode, productData.Cost, productData.CostMonth, productData.CostYear}),
+                                 "INSERT INTO productcost (ProductCostGroupID, ProductID, CostMonth, CostYear, Cost, UpdateStaffID, UpdateDate) " &
                                  "SELECT @group, ProductID, @month, @year, @cost, @staff, NOW() FROM products WHERE ProductCode = @code " &
                                  "ON DUPLICATE KEY UPDATE Cost = VALUES(Cost), UpdateStaffID = VALUES(UpdateStaffID), UpdateDate = VALUES(UpdateDate)",
-                                 costGroupID, costRows, staffID, errorMessage)
+                                 costGroupID, staffID, errorMessage)
         End Function
 
         ''' <summary>
-        ''' Runs strSQL once for each of costRows (code, cost, month, year) in one transaction.
-        ''' On a database error it rolls back and returns False with the error's message.
+        ''' Runs strSQL once for each of costRows (code, cost, month, year) in one transaction, or
+        ''' refuses the list where canInsertList is False. On a database error it rolls back and
+        ''' returns False with the error's message.
         ''' </summary>
-        Private Shared Function WriteCostList(objCnn As MySql.Data.MySqlClient.MySqlConnection, strSQL As String, costGroupID As Integer, costRows As List(Of Object()), staffID As Integer, ByRef errorMessage As String) As Boolean
+        Private Shared Function WriteCostList(objCnn As MySql.Data.MySqlClient.MySqlConnection, canInsertList As Boolean, costRows As List(Of Object()), strSQL As String, costGroupID As Integer, staffID As Integer, ByRef errorMessage As String) As Boolean
+            If canInsertList = False Then
+                errorMessage = "The list holds rows that cannot be imported"
+                Return False
+            End If
+
             Dim trans As MySql.Data.MySqlClient.MySqlTransaction = objCnn.BeginTransaction
             Try
                 Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(strSQL, objCnn, trans)
