@@ -89,19 +89,15 @@ Public Class PageTests
         Assert.Equal({"3", "2003"}, page.Rows.Select(Function(row) row(0)))
     End Sub
 
-    <Fact>
-    Public Sub ImportWritesTheListIntoTheCostGroup()
-        Dim material As New PageSession("?CostGroupID=21")
-        material.Post("materials.csv", MaterialCsv, "cmdUploadFile", "Upload")
-        material.Post(Nothing, Nothing, "cmdImportfile", "Import")
-        Assert.EndsWith("Inventory/Material_Cost.aspx?MaterialCostGroupID=21", material.Location)
-        Assert.Equal(2, CostListRuleTests.Count("SELECT COUNT(*) FROM materialcost WHERE MaterialCostGroupID = 21"))
-
-        Dim product As New PageSession("?CostGroupID=21&ImportType=1")
-        product.Post("products.csv", "ProductCode,Cost,CostMonth,CostYear" & vbLf & "P001,30,5,2026" & vbLf, "cmdUploadFile", "Upload")
-        product.Post(Nothing, Nothing, "cmdImportfile", "Import")
-        Assert.EndsWith("Inventory/Product_Cost.aspx?ProductCostGroupID=21", product.Location)
-        Assert.Equal(1, CostListRuleTests.Count("SELECT COUNT(*) FROM productcost WHERE ProductCostGroupID = 21 AND CostMonth = 5 AND CostYear = 2026"))
+    <Theory>
+    <InlineData("?CostGroupID=21", MaterialCsv, "Inventory/Material_Cost.aspx?MaterialCostGroupID=21", "SELECT COUNT(*) FROM materialcost WHERE MaterialCostGroupID = 21", 2)>
+    <InlineData("?CostGroupID=21&ImportType=1", "ProductCode,Cost,CostMonth,CostYear" & vbLf & "P001,30,5,2026" & vbLf, "Inventory/Product_Cost.aspx?ProductCostGroupID=21", "SELECT COUNT(*) FROM productcost WHERE ProductCostGroupID = 21 AND CostMonth = 5 AND CostYear = 2026", 1)>
+    Public Sub ImportWritesTheListIntoTheCostGroup(query As String, csv As String, costTable As String, countSQL As String, rowCount As Integer)
+        Dim page As New PageSession(query)
+        page.Post("costs.csv", csv, "cmdUploadFile", "Upload")
+        page.Post(Nothing, Nothing, "cmdImportfile", "Import")
+        Assert.EndsWith(costTable, page.Location)
+        Assert.Equal(rowCount, CostListRuleTests.Count(countSQL))
     End Sub
 
     <Fact>
