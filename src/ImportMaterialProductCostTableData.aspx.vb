@@ -64,7 +64,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
             ' The import button starts disabled on every request; only
             ' DisplayMaterialCostTableList or DisplayProductCostTableList turn it back on, when
-            ' the list is non-empty and no rendered row failed. Those run after Page_Load, so
+            ' the list is non-empty and none of its rows failed. Those run after Page_Load, so
             ' their setting wins. The confirm text sits inside single quotes in the script.
             cmdImportfile.Attributes.Item("onclick") = "if (! confirm('" & strErrorMsg & "')) return false;"
             cmdImportfile.Enabled = False
@@ -169,12 +169,15 @@ Partial Public Class ImportMaterialProductCostTableData
 
         Dim strImportErrorMessage As String
         Dim strExcelConnString As String = ""
+        Dim strExcelPath As String = ""
 
         Try
             If FileUpload1.HasFile Then
+                ' A new file is previewed in full; the error-only filter of an earlier file is
+                ' cleared.
+                chkDisplayOnlyCanNotImport.Checked = False
 
                 Dim chkExcelFile As Boolean
-                Dim strExcelPath As String
                 Dim strFileName As String
                 Dim strExcelExtension As String
 
@@ -188,9 +191,9 @@ Partial Public Class ImportMaterialProductCostTableData
                     Directory.CreateDirectory(strExcelPath)
                 End If
 
-                ' The upload keeps its client file name under App_Data, so two uploads with the
-                ' same name write to the same path.
-                strExcelPath += strFileName
+                ' The upload is saved under App_Data with a new GUID before its client file name,
+                ' so two uploads with the same name never share a path.
+                strExcelPath += Guid.NewGuid.ToString & "_" & strFileName
 
                 FileUpload1.SaveAs(strExcelPath)
 
@@ -211,6 +214,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
                     Case Else
                         Response.Write("Invalid file type.")
+                        File.Delete(strExcelPath)
                         Exit Sub
                 End Select
 
@@ -304,6 +308,10 @@ Partial Public Class ImportMaterialProductCostTableData
             ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & strImportErrorMessage & " :" & ex.Message.ToString.Replace("'", "") & "');", True)
 
             responseText.InnerHtml = ""
+
+            If File.Exists(strExcelPath) Then
+                File.Delete(strExcelPath)
+            End If
         End Try
 
     End Sub
@@ -435,11 +443,11 @@ Partial Public Class ImportMaterialProductCostTableData
 
                     stringBuilderTable.Append("<tr bgColor=""" & backgoundColor & """>")
                     stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """>" & intCtrlP + 1 & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialCode.ToString) & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialName.ToString) & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Format(materialCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).UnitName.ToString) & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).ErrorText.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialCode.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialName.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Format(materialCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).UnitName.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).ErrorText.ToString) & "</td>")
                     stringBuilderTable.Append("</tr>")
 
                     intCountTotalRow = intCountTotalRow + 1
@@ -471,11 +479,11 @@ Partial Public Class ImportMaterialProductCostTableData
 
                             stringBuilderTable.Append("<tr bgColor=""" & backgoundColor & """>")
                             stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """>" & intCtrlP + 1 & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialCode.ToString) & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialName.ToString) & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Format(materialCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).UnitName.ToString) & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).ErrorText.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialCode.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).MaterialName.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Format(materialCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).UnitName.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(materialCostList(intCtrlP).ErrorText.ToString) & "</td>")
                             stringBuilderTable.Append("</tr>")
                         End If
 
@@ -520,8 +528,13 @@ Partial Public Class ImportMaterialProductCostTableData
         stringBuilderTable.Append("</table>")
         responseText.InnerHtml = stringBuilderTable.ToString
 
-        ' Any failing row that is rendered, or an empty list, disables the import button. The
-        ' error-only checkbox is shown only when a failing row was rendered.
+        ' A failing row on any page, rendered or not, keeps the import button disabled.
+        If materialCostList.Exists(Function(costRow) costRow.CanInsertData = False) Then
+            canImportMaterialCostData = False
+        End If
+
+        ' Any failing row in the list, or an empty list, disables the import button. The
+        ' error-only checkbox is shown only when the list holds a failing row.
         If canImportMaterialCostData = False Then
             cmdImportfile.Enabled = False
 
@@ -681,19 +694,19 @@ Partial Public Class ImportMaterialProductCostTableData
 
                     stringBuilderTable.Append("<tr bgColor=""" & backgoundColor & """>")
                     stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """>" & intCtrlP + 1 & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductCode.ToString) & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductName.ToString) & "</td>")
-                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Format(productCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductCode.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductName.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Format(productCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
                     If bIsNormalGroup Then
                         If productCostList(intCtrlP).ImportProductCostGroupID = -1 Then
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & productCostList(intCtrlP).CostMonth & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & productCostList(intCtrlP).CostYear & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & productCostList(intCtrlP).CostMonth & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & productCostList(intCtrlP).CostYear & "</td>")
                         Else
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>-</td>")
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>-</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>-</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>-</td>")
                         End If
                     End If
-                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ErrorText.ToString) & "</td>")
+                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ErrorText.ToString) & "</td>")
                     stringBuilderTable.Append("</tr>")
 
                     intCountTotalRow = intCountTotalRow + 1
@@ -721,19 +734,19 @@ Partial Public Class ImportMaterialProductCostTableData
 
                             stringBuilderTable.Append("<tr bgColor=""" & backgoundColor & """>")
                             stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """>" & intCtrlP + 1 & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductCode.ToString) & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductName.ToString) & "</td>")
-                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & " class=""" & styleClass & """>" & Format(productCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductCode.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ProductName.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:left;" & styleText & """ class=""" & styleClass & """>" & Format(productCostList(intCtrlP).Cost, "#,##0.0000") & "</td>")
                             If bIsNormalGroup Then
                                 If productCostList(intCtrlP).ImportProductCostGroupID = -1 Then
-                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & productCostList(intCtrlP).CostMonth & "</td>")
-                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & productCostList(intCtrlP).CostYear & "</td>")
+                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & productCostList(intCtrlP).CostMonth & "</td>")
+                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & productCostList(intCtrlP).CostYear & "</td>")
                                 Else
-                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>-</td>")
-                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>-</td>")
+                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>-</td>")
+                                    stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>-</td>")
                                 End If
                             End If
-                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & " class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ErrorText.ToString) & "</td>")
+                            stringBuilderTable.Append("<td style=""text-align:center;" & styleText & """ class=""" & styleClass & """>" & Server.HtmlEncode(productCostList(intCtrlP).ErrorText.ToString) & "</td>")
                             stringBuilderTable.Append("</tr>")
                         End If
 
@@ -774,6 +787,11 @@ Partial Public Class ImportMaterialProductCostTableData
         stringBuilderTable.Append("</table>")
         responseText.InnerHtml = stringBuilderTable.ToString
 
+        ' A failing row on any page, rendered or not, keeps the import button disabled.
+        If productCostList.Exists(Function(costRow) costRow.CanInsertData = False) Then
+            canImportMaterialCostData = False
+        End If
+
         If canImportMaterialCostData = False Then
             cmdImportfile.Enabled = False
 
@@ -811,7 +829,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
         Select Case importCostType
             Case COSTTYPE_PRODUCT
-                lstProductCostTable_Data = CType(Session("CostTableListFromFile"), List(Of ImportProductCostTable_Data))
+                lstProductCostTable_Data = TryCast(Session("CostTableListFromFile"), List(Of ImportProductCostTable_Data))
                 If lstProductCostTable_Data Is Nothing Then
                     alertMsg = BackOfficeReport.GetLanguageText(dtLangData, 11, strLangColumnName, "เกิดข้อผิลพลาดในการ Import File ไม่พบข้อมูลในการ import file")
                     ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & alertMsg & "');", True)
@@ -830,7 +848,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
             Case Else
 
-                lstMaterialCostTable_Data = CType(Session("CostTableListFromFile"), List(Of ImportMaterialCostTable_Data))
+                lstMaterialCostTable_Data = TryCast(Session("CostTableListFromFile"), List(Of ImportMaterialCostTable_Data))
                 If lstMaterialCostTable_Data Is Nothing Then
                     alertMsg = BackOfficeReport.GetLanguageText(dtLangData, 11, strLangColumnName, "เกิดข้อผิลพลาดในการ Import File ไม่พบข้อมูลในการ import file")
                     ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & alertMsg & "');", True)

@@ -6,7 +6,7 @@ Public Class PageSession
     Public Const PageUrl As String = "http://127.0.0.1:8080/ImportMaterialProductCostTableData.aspx"
 
     Private ReadOnly client As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False})
-    Private ReadOnly query As String
+    Public Query As String
     Public Html As String
     Public Location As String
 

@@ -73,10 +73,10 @@ Public Class PageTests
     <InlineData("?CostGroupID=1", "M001")>
     <InlineData("?CostGroupID=1&ImportType=1", "P001")>
     Public Sub PreviewPagesAndFiltersFailingRows(query As String, code As String)
-        ' 2005 rows, of which rows 3 and 2003 fail.
+        ' 2005 rows, of which rows 3 and 4 fail, both on page 1.
         Dim csv As New Text.StringBuilder("Code,Cost" & vbLf)
         For intRow As Integer = 1 To 2005
-            csv.Append(code & "," & If(intRow Mod 2000 = 3, "-1", "2") & vbLf)
+            csv.Append(code & "," & If(intRow = 3 Or intRow = 4, "-1", "2") & vbLf)
         Next
         Dim page As New PageSession(query)
         page.Post("long.csv", csv.ToString, "cmdUploadFile", "Upload")
@@ -84,9 +84,10 @@ Public Class PageTests
 
         page.Post(Nothing, Nothing, "ddlDisplay", "2")
         Assert.Equal({"2001", "2002", "2003", "2004", "2005"}, page.Rows.Select(Function(row) row(0)))
+        Assert.False(page.ImportEnabled)
 
         page.Post(Nothing, Nothing, "chkDisplayOnlyCanNotImport", "on", "__EVENTTARGET", "chkDisplayOnlyCanNotImport")
-        Assert.Equal({"3", "2003"}, page.Rows.Select(Function(row) row(0)))
+        Assert.Equal({"3", "4"}, page.Rows.Select(Function(row) row(0)))
     End Sub
 
     <Theory>
@@ -107,6 +108,13 @@ Public Class PageTests
         page.Post(Nothing, Nothing, "cmdImportfile", "Import")
         Assert.Equal("เกิดข้อผิดพลาดในการ Import File ไม่พบข้อมูลกลุ่มต้นทุนที่ต้องการ import", page.Alert)
         Assert.Equal(0, CostListRuleTests.Count("SELECT COUNT(*) FROM materialcost WHERE MaterialCostGroupID = 0"))
+
+        ' A product page whose session list was replaced by a material upload in another tab.
+        page.Query = "?CostGroupID=1"
+        page.Post("materials.csv", MaterialCsv, "cmdUploadFile", "Upload")
+        page.Query = "?CostGroupID=1&ImportType=1"
+        page.Post(Nothing, Nothing, "cmdImportfile", "Import")
+        Assert.Equal("เกิดข้อผิดพลาดในการ Import File ไม่พบข้อมูลในการ import file", page.Alert)
     End Sub
 
     <Fact>
