@@ -528,13 +528,12 @@ Partial Public Class ImportMaterialProductCostTableData
         stringBuilderTable.Append("</table>")
         responseText.InnerHtml = stringBuilderTable.ToString
 
-        ' A failing row on any page, rendered or not, keeps the import button disabled.
+        ' A failing row on any page, rendered or not, or an empty list, disables the import
+        ' button. The error-only checkbox is shown only when the list holds a failing row.
         If materialCostList.Exists(Function(costRow) costRow.CanInsertData = False) Then
             canImportMaterialCostData = False
         End If
 
-        ' Any failing row in the list, or an empty list, disables the import button. The
-        ' error-only checkbox is shown only when the list holds a failing row.
         If canImportMaterialCostData = False Then
             cmdImportfile.Enabled = False
 
