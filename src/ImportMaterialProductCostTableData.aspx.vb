@@ -53,20 +53,20 @@ Partial Public Class ImportMaterialProductCostTableData
             Call SetLangaugeDataTable()
             Call SetTextInLabel()
 
-            Dim strErrorMsg As String
+            Dim strConfirmMsg As String
 
             Select Case importCostType
                 Case COSTTYPE_PRODUCT
-                    strErrorMsg = BackOfficeReport.GetLanguageText(dtLangData, 15, strLangColumnName, "คุณต้องการ Import File Product Cost นี้ใช่หรือไม่")
+                    strConfirmMsg = BackOfficeReport.GetLanguageText(dtLangData, 15, strLangColumnName, "คุณต้องการ Import File Product Cost นี้ใช่หรือไม่")
                 Case Else
-                    strErrorMsg = BackOfficeReport.GetLanguageText(dtLangData, 14, strLangColumnName, "คุณต้องการ Import File Material Cost นี้ใช่หรือไม่")
+                    strConfirmMsg = BackOfficeReport.GetLanguageText(dtLangData, 14, strLangColumnName, "คุณต้องการ Import File Material Cost นี้ใช่หรือไม่")
             End Select
 
             ' The import button starts disabled on every request; only
             ' DisplayMaterialCostTableList or DisplayProductCostTableList turn it back on, when
             ' the list is non-empty and none of its rows failed. Those run after Page_Load, so
             ' their setting wins. The confirm text sits inside single quotes in the script.
-            cmdImportfile.Attributes.Item("onclick") = "if (! confirm('" & strErrorMsg & "')) return false;"
+            cmdImportfile.Attributes.Item("onclick") = "if (! confirm('" & strConfirmMsg & "')) return false;"
             cmdImportfile.Enabled = False
 
 
@@ -125,7 +125,7 @@ Partial Public Class ImportMaterialProductCostTableData
         Dim strLangPath As String = Request.PhysicalApplicationPath
         Dim strLangFile As String = "Language09.xml"
 
-        Dim strLangPrefix As Integer = 9010
+        Dim intLangPrefix As Integer = 9010
 
         If Session("LangID") Is Nothing Then
             Session("LangID") = 1
@@ -137,7 +137,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
         ' All GetLanguageText ids on this page are looked up in this table, with the literal text
         ' used as the fallback.
-        dtLangData = BackOfficeReport.GetLanguageDataTable(strLangPath, strLangFile, CStr(strLangPrefix), 1)
+        dtLangData = BackOfficeReport.GetLanguageDataTable(strLangPath, strLangFile, CStr(intLangPrefix), 1)
     End Sub
 
     Private Sub SetTextInLabel()
@@ -228,7 +228,7 @@ Partial Public Class ImportMaterialProductCostTableData
                     excel_cmd.Connection = excel_cnn
 
                     Dim oleda As New System.Data.OleDb.OleDbDataAdapter(excel_cmd)
-                    Dim ds As New DataTable()
+                    Dim dtExcelData As New DataTable()
 
                     excel_cnn.Open()
 
@@ -241,11 +241,11 @@ Partial Public Class ImportMaterialProductCostTableData
                     ' Read Data from First Sheet
                     excel_cmd.CommandText = "SELECT * FROM [" & strConnSheetName & "]"
                     oleda.SelectCommand = excel_cmd
-                    oleda.Fill(ds)
+                    oleda.Fill(dtExcelData)
 
                     excel_cnn.Close()
 
-                    Session("dtExcelData") = ds
+                    Session("dtExcelData") = dtExcelData
 
                 Else
                     strImportErrorMessage = ""
@@ -334,7 +334,7 @@ Partial Public Class ImportMaterialProductCostTableData
         Dim intStartRecord As Integer = 0
         Dim intEndRecord As Integer = 0
 
-        Dim strDisplayError As Boolean
+        Dim bDisplayOnlyError As Boolean
         Dim intCountTotalRow As Integer
 
         Dim canImportMaterialCostData As Boolean
@@ -345,9 +345,9 @@ Partial Public Class ImportMaterialProductCostTableData
         ' The filter applies only while the checkbox is visible. A render makes it visible only
         ' after finding a failing row, and the first load hides it.
         If chkDisplayOnlyCanNotImport.Visible = True And chkDisplayOnlyCanNotImport.Checked = True Then
-            strDisplayError = True
+            bDisplayOnlyError = True
         Else
-            strDisplayError = False
+            bDisplayOnlyError = False
         End If
 
         strCanImportMaterialCostData = ""
@@ -383,7 +383,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
         If materialCostList.Count > 0 Then
 
-            If strDisplayError Then
+            If bDisplayOnlyError Then
 
                 Dim intCountRecord As Integer = 0
 
@@ -424,7 +424,7 @@ Partial Public Class ImportMaterialProductCostTableData
             Dim styleClass As String = "smallText"
             Dim backgoundColor As String = "#eeeeee"
 
-            If strDisplayError = False Then
+            If bDisplayOnlyError = False Then
 
                 For intCtrlP = intStartRecord To intEndRecord
 
@@ -578,22 +578,22 @@ Partial Public Class ImportMaterialProductCostTableData
         Dim intStartRecord As Integer = 0
         Dim intEndRecord As Integer = 0
 
-        Dim strDisplayError As Boolean
+        Dim bDisplayOnlyError As Boolean
         Dim intCountTotalRow As Integer
 
-        Dim canImportMaterialCostData As Boolean
+        Dim canImportProductCostData As Boolean
         Dim stringBuilderTable As StringBuilder
 
         Dim alertMsg As String
 
         If chkDisplayOnlyCanNotImport.Visible = True And chkDisplayOnlyCanNotImport.Checked = True Then
-            strDisplayError = True
+            bDisplayOnlyError = True
         Else
-            strDisplayError = False
+            bDisplayOnlyError = False
         End If
 
         strCanImportMaterialCostData = ""
-        canImportMaterialCostData = True
+        canImportProductCostData = True
         intCountTotalRow = 0
 
         stringBuilderTable = New StringBuilder
@@ -627,7 +627,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
         'Script create table body start
 
-        canImportMaterialCostData = True
+        canImportProductCostData = True
 
         If pageNo <= 0 Then
             pageNo = 1
@@ -637,7 +637,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
         If productCostList.Count > 0 Then
 
-            If strDisplayError Then
+            If bDisplayOnlyError Then
 
                 Dim intCountRecord As Integer = 0
 
@@ -674,7 +674,7 @@ Partial Public Class ImportMaterialProductCostTableData
             Dim styleClass As String = "smallText"
             Dim backgoundColor As String = "#eeeeee"
 
-            If strDisplayError = False Then
+            If bDisplayOnlyError = False Then
 
                 For intCtrlP = intStartRecord To intEndRecord
 
@@ -686,7 +686,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
                     If productCostList(intCtrlP).CanInsertData = False Then
                         styleText = "color: Red;"
-                        canImportMaterialCostData = False
+                        canImportProductCostData = False
                     Else
                         styleText = ""
                     End If
@@ -726,7 +726,7 @@ Partial Public Class ImportMaterialProductCostTableData
 
                             If productCostList(intCtrlP).CanInsertData = False Then
                                 styleText = "color: Red;"
-                                canImportMaterialCostData = False
+                                canImportProductCostData = False
                             Else
                                 styleText = ""
                             End If
@@ -788,10 +788,10 @@ Partial Public Class ImportMaterialProductCostTableData
 
         ' A failing row on any page, rendered or not, keeps the import button disabled.
         If productCostList.Exists(Function(costRow) costRow.CanInsertData = False) Then
-            canImportMaterialCostData = False
+            canImportProductCostData = False
         End If
 
-        If canImportMaterialCostData = False Then
+        If canImportProductCostData = False Then
             cmdImportfile.Enabled = False
 
             If displayErrorMessage = True Then
