@@ -305,7 +305,7 @@ Partial Public Class ImportMaterialProductCostTableData
             strImportErrorMessage = BackOfficeReport.GetLanguageText(dtLangData, 9, strLangColumnName, "เกิดข้อผิลพลาดในการ Upload File")
             ' Apostrophes are stripped because the message goes inside a single-quoted JavaScript
             ' string.
-            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & strImportErrorMessage & " :" & ex.Message.ToString.Replace("'", "") & "');", True)
+            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & strImportErrorMessage & " :" & ex.Message.Replace("'", "") & "');", True)
 
             responseText.InnerHtml = ""
 
@@ -327,7 +327,6 @@ Partial Public Class ImportMaterialProductCostTableData
         Dim intCtrlC As Integer
 
         Dim displayRow As Integer = 2000
-        Dim strCanImportMaterialCostData As String
 
         Dim intTotalRecord As Integer = 0
         Dim intTotalPage As Integer = 0
@@ -350,7 +349,6 @@ Partial Public Class ImportMaterialProductCostTableData
             bDisplayOnlyError = False
         End If
 
-        strCanImportMaterialCostData = ""
         canImportMaterialCostData = True
         intCountTotalRow = 0
 
@@ -400,24 +398,24 @@ Partial Public Class ImportMaterialProductCostTableData
             End If
 
             'หาจำนวนหน้าทั้งหมด
-            intTotalPage = CInt(Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(intTotalRecord / displayRow))))
+            intTotalPage = CInt(Math.Ceiling(intTotalRecord / displayRow))
 
             ' This happens when the filtered count is smaller than the requested page, for example
             ' after the error-only checkbox is ticked. The page is then clamped to the last one.
             If pageNo > intTotalPage Then    'ถ้า page สุดท้ายเต็ม จะได้ pageNo > TotalPage
                 pageNo = intTotalPage
-                intStartRecord = ((intTotalPage - 1) * Convert.ToInt32(displayRow))
+                intStartRecord = (intTotalPage - 1) * displayRow
 
             Else
-                intStartRecord = (pageNo - 1) * Convert.ToInt32(displayRow)
+                intStartRecord = (pageNo - 1) * displayRow
             End If
 
             ' On the last page the end is the final record, so 4500 records on page 3 give rows
             ' 4000 to 4499. Earlier pages end at start + 1999, so page 2 gives 2000 to 3999.
             If pageNo = intTotalPage Then
-                intEndRecord = Convert.ToInt32(intTotalRecord) - 1
+                intEndRecord = intTotalRecord - 1
             Else
-                intEndRecord = intStartRecord + (Convert.ToInt32(displayRow) - 1)
+                intEndRecord = intStartRecord + (displayRow - 1)
             End If
 
             Dim styleText As String = ""
@@ -571,7 +569,6 @@ Partial Public Class ImportMaterialProductCostTableData
         Dim intCtrlC As Integer
 
         Dim displayRow As Integer = 2000
-        Dim strCanImportMaterialCostData As String
 
         Dim intTotalRecord As Integer = 0
         Dim intTotalPage As Integer = 0
@@ -592,7 +589,6 @@ Partial Public Class ImportMaterialProductCostTableData
             bDisplayOnlyError = False
         End If
 
-        strCanImportMaterialCostData = ""
         canImportProductCostData = True
         intCountTotalRow = 0
 
@@ -654,20 +650,20 @@ Partial Public Class ImportMaterialProductCostTableData
             End If
 
             'หาจำนวนหน้าทั้งหมด
-            intTotalPage = CInt(Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(intTotalRecord / displayRow))))
+            intTotalPage = CInt(Math.Ceiling(intTotalRecord / displayRow))
 
             If pageNo > intTotalPage Then    'ถ้า page สุดท้ายเต็ม จะได้ pageNo > TotalPage
                 pageNo = intTotalPage
-                intStartRecord = ((intTotalPage - 1) * Convert.ToInt32(displayRow))
+                intStartRecord = (intTotalPage - 1) * displayRow
 
             Else
-                intStartRecord = (pageNo - 1) * Convert.ToInt32(displayRow)
+                intStartRecord = (pageNo - 1) * displayRow
             End If
 
             If pageNo = intTotalPage Then
-                intEndRecord = Convert.ToInt32(intTotalRecord) - 1
+                intEndRecord = intTotalRecord - 1
             Else
-                intEndRecord = intStartRecord + (Convert.ToInt32(displayRow) - 1)
+                intEndRecord = intStartRecord + (displayRow - 1)
             End If
 
             Dim styleText As String = ""
@@ -895,7 +891,7 @@ Partial Public Class ImportMaterialProductCostTableData
             End Select
 
         Catch ex As Exception
-            alertMsg = BackOfficeReport.GetLanguageText(dtLangData, 13, strLangColumnName, "เกิดข้อผิลพลาดในการ Import File") & " : " & ex.Message.ToString.Replace("'", "")
+            alertMsg = BackOfficeReport.GetLanguageText(dtLangData, 13, strLangColumnName, "เกิดข้อผิลพลาดในการ Import File") & " : " & ex.Message.Replace("'", "")
             ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & alertMsg & "');", True)
         End Try
 
