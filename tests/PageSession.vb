@@ -11,7 +11,7 @@ Public Class PageSession
     Public Location As String
 
     Public Sub New(query As String)
-        Me.query = query
+        Me.Query = query
         Send(client.GetAsync(PageUrl & query).Result)
     End Sub
 
@@ -38,7 +38,7 @@ Public Class PageSession
         If fileName IsNot Nothing Then
             form.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(fileText)), "FileUpload1", fileName)
         End If
-        Send(client.PostAsync(PageUrl & query, form).Result)
+        Send(client.PostAsync(PageUrl & Query, form).Result)
     End Sub
 
     Private Sub Send(response As HttpResponseMessage)
